@@ -29,9 +29,11 @@ End Class
 Public Module Aggiornamenti
     ' Editore atteso nella firma digitale del pacchetto di aggiornamento.
     Private Const Editore As String = "EDITORE ESEMPIO"
+    ' La cartella di download dell'editore (CartellaDownload in App.config), scritta prima di
+    ' UrlLatest che la usa.
+    Private ReadOnly PrefissoAmmesso As String = ConfigurationManager.AppSettings("CartellaDownload")
     ' latest.json viene letto dal server senza usarne copie in cache.
-    Public ReadOnly UrlLatest As String = "https://www.editore.example/gestione-allocazioni/download/latest.json"
-    Private ReadOnly PrefissoAmmesso As String = "https://www.editore.example/gestione-allocazioni/download/"
+    Public ReadOnly UrlLatest As String = PrefissoAmmesso & "latest.json"
     ' WINTRUST_ACTION_GENERIC_VERIFY_V2: criterio standard di validazione
     ' della firma Authenticode.
     Private ReadOnly GenericVerifyV2 As New Guid("00AAC56B-CD44-11d0-8CC2-00C04FC295EE")
