@@ -79,7 +79,7 @@ Public Class AggiornamentiTests
     <Fact>
     Sub ScaricaEVerificaAsync_scarta_indirizzo_dimensione_e_impronta_sbagliati()
         Pubblica("p.msi", "pacchetto")
-        Dim impronta = BitConverter.ToString(SHA256.Create().ComputeHash(File.ReadAllBytes(Path.Combine(server.Cartella, "download", "p.msi")))).Replace("-", "").ToLowerInvariant()
+        Dim impronta = BitConverter.ToString(SHA256.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("pacchetto"))).Replace("-", "").ToLowerInvariant()
         Dim prova = Function(url As String, dimensione As Long, sha As String) As Exception
                         If Directory.Exists(scaricati) Then Directory.Delete(scaricati, True)
                         Dim info = New InfoAggiornamento With {.Url = url, .Dimensione = dimensione, .Sha256 = sha}

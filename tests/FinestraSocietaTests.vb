@@ -14,6 +14,16 @@ Public Class FinestraSocietaTests
         Ctl(Of Button)(f, nome).PerformClick()
     End Sub
 
+    ''' <summary>Compila il riquadro come farebbe l'utente.</summary>
+    Private Shared Sub Compila(f As Form, nome As String, modo As String, link As String, utente As String, token As String, destinazione As String)
+        Testo(f, "txtNome").Text = nome
+        Ctl(Of ComboBox)(f, "cmbModo").SelectedItem = modo
+        Testo(f, "txtLink").Text = link
+        Testo(f, "txtUtente").Text = utente
+        Testo(f, "txtToken").Text = token
+        Testo(f, "txtDestinazione").Text = destinazione
+    End Sub
+
     Private Shared Function Societa() As String()
         Return ArchivioSocieta.Carica().Rows.Cast(Of DataRow).Select(Function(r) r("Soc").ToString()).ToArray()
     End Function
@@ -55,12 +65,7 @@ Public Class FinestraSocietaTests
         Archivio(Alfa)
         Using f = Apri()
             Premi(f, "btnNuova")
-            Testo(f, "txtNome").Text = " Gamma "
-            Ctl(Of ComboBox)(f, "cmbModo").SelectedItem = "WebDAV"
-            Testo(f, "txtLink").Text = "http://cloud.example/dav"
-            Testo(f, "txtUtente").Text = "utente"
-            Testo(f, "txtToken").Text = "segreto"
-            Testo(f, "txtDestinazione").Text = "/d3"
+            Compila(f, " Gamma ", "WebDAV", "http://cloud.example/dav", "utente", "segreto", "/d3")
             Assert.Null(Rispondi("OK", Sub() Premi(f, "btnSalva")))
             Assert.Equal("Gamma", Ctl(Of ListBox)(f, "lstSocieta").SelectedItem)
             Assert.Equal("Gamma", f.SocietaSelezionata)
@@ -84,12 +89,7 @@ Public Class FinestraSocietaTests
         Dim prima = File.ReadAllText(ArchivioSocieta.FileArchivio)
         Using f = Apri()
             Premi(f, "btnNuova")
-            Testo(f, "txtNome").Text = nome
-            Ctl(Of ComboBox)(f, "cmbModo").SelectedItem = modo
-            Testo(f, "txtLink").Text = link
-            Testo(f, "txtUtente").Text = utente
-            Testo(f, "txtToken").Text = token
-            Testo(f, "txtDestinazione").Text = destinazione
+            Compila(f, nome, modo, link, utente, token, destinazione)
             Assert.Equal(messaggio, Rispondi("OK", Sub() Premi(f, "btnSalva")))
             Assert.Equal({"Alfa"}, Ctl(Of ListBox)(f, "lstSocieta").Items.Cast(Of String)())
         End Using
