@@ -152,6 +152,10 @@ Public Class frmSocieta
             Me.caricamento = False
             Exit Sub
         End If
+        ' A save rebuilds the list on the saved company, so the clicked one is selected again.
+        Me.caricamento = True
+        Me.lstSocieta.SelectedIndex = Me.righe.IndexOf(r)
+        Me.caricamento = False
         Mostra(r)
     End Sub
 
@@ -285,7 +289,8 @@ Public Class frmSocieta
         If Me.corrente Is Nothing Then Me.tabella.Rows.Add(r)
 
         ' Scrive l'archivio e tiene Me.SocietaSelezionata se l'archivio è salvato bene, altrimenti ripristina
-        If Not SalvaArchivio() Then Me.tabella.RejectChanges() : AggiornaElenco(If(Me.corrente Is Nothing, Nothing, Me.corrente("Soc").ToString())) : Return False
+        ' la tabella e lascia nel riquadro i dati scritti dall'utente
+        If Not SalvaArchivio() Then Me.tabella.RejectChanges() : Return False
 
         ' Aggiorna l'elenco evidenziando la società appena salvata
         Me.modificata = False

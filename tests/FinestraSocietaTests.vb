@@ -102,6 +102,11 @@ Public Class FinestraSocietaTests
         Dim prima = File.ReadAllText(ArchivioSocieta.FileArchivio)
         Using f = Apri()
             Testo(f, "txtDestinazione").Text = "/nuova"
+            Directory.CreateDirectory(ArchivioSocieta.FileArchivio & ".tmp")
+            Assert.StartsWith("Salvataggio dell'archivio delle società non riuscito", Rispondi("OK", Sub() Premi(f, "btnSalva")))
+            Assert.Equal("/nuova", Testo(f, "txtDestinazione").Text)
+            Assert.Equal(prima, File.ReadAllText(ArchivioSocieta.FileArchivio))
+            Directory.Delete(ArchivioSocieta.FileArchivio & ".tmp")
             Assert.Null(Rispondi("OK", Sub() Premi(f, "btnSalva")))
         End Using
         Assert.Equal({"Alfa", "Beta"}, Societa())
@@ -153,8 +158,12 @@ Public Class FinestraSocietaTests
         Assert.Equal("Beta", Testo(f, "txtNome").Text)
         Assert.Equal(prima, File.ReadAllText(ArchivioSocieta.FileArchivio))
         Testo(f, "txtDestinazione").Text = "/y"
-        Rispondi("Yes", Sub() Premi(f, "btnNuova"))
+        Rispondi("Yes", Sub() elenco.SelectedIndex = 0)
+        Assert.Equal({"Alfa", "Alfa"}, {elenco.SelectedItem, Testo(f, "txtNome").Text})
         Assert.Equal("/y", ArchivioSocieta.Carica().Rows(1)("Destinazione"))
+        Testo(f, "txtDestinazione").Text = "/z"
+        Rispondi("Yes", Sub() Premi(f, "btnNuova"))
+        Assert.Equal("/z", ArchivioSocieta.Carica().Rows(0)("Destinazione"))
         Assert.Equal("", Testo(f, "txtNome").Text)
         Assert.Equal("Salvare le modifiche a la nuova società?", Rispondi("Cancel", AddressOf f.Close))
         Assert.True(f.Visible)
