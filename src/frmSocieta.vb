@@ -207,11 +207,11 @@ Public Class frmSocieta
 
         ' Prima società dopo quella eliminata tra quelle residue da selezionare
         Dim pos = Me.righe.IndexOf(Me.corrente)
-        Dim riga As String = Nothing
+        Dim daSelezionare As String = Nothing
         ' Selects the next company, or the previous one when the deleted row is last. With three
         ' rows, deleting index 0 selects index 1 and deleting index 2 selects index 1. With only
-        ' one row, riga stays Nothing and the empty list leads to NuovaSocieta.
-        If Me.righe.Count > 1 Then riga = Me.righe(If(pos + 1 < Me.righe.Count, pos + 1, pos - 1))("Soc").ToString()
+        ' one row, daSelezionare stays Nothing and the empty list leads to NuovaSocieta.
+        If Me.righe.Count > 1 Then daSelezionare = Me.righe(If(pos + 1 < Me.righe.Count, pos + 1, pos - 1))("Soc").ToString()
 
         Me.corrente.Delete()
         ' RejectChanges brings the deleted row back as it was, because SalvaArchivio accepts after
@@ -219,7 +219,7 @@ Public Class frmSocieta
         ' the same company.
         If Not SalvaArchivio() Then Me.tabella.RejectChanges() : AggiornaElenco(nome) : Exit Sub
         Me.modificata = False
-        AggiornaElenco(riga)
+        AggiornaElenco(daSelezionare)
         If Me.righe.Count = 0 Then NuovaSocieta(Nothing)
     End Sub
 
